@@ -427,7 +427,7 @@ Inherits UserControl
                         ' YearSelected is not "CurrentYear", so the first entry is expected to be
                         ' the current year.
                         Dim flname As XElement = (From txY In docW4 Select txY).First
-                        For Each year In taxPayerYear.Descendants
+                        For Each year As XElement In taxPayerYear.Descendants
                             ' Filing status, total allowances and additional amount stay with each
                             ' year. Every other element is copied.
                             If year.Name.ToString <> print_w4 + "_Single" AndAlso year.Name.ToString <> print_w4 + "_Married" AndAlso year.Name.ToString <> print_w4 + "_MarriedSingleRate" AndAlso year.Name.ToString <> print_w4 + "_TotalAllowances" AndAlso year.Name.ToString <> print_w4 + "_AdditionalAmount" AndAlso year.Name.ToString <> "YearSelected" Then

@@ -272,7 +272,7 @@ Partial Public Class VelreLorInterop
             Trace.WriteLine("found " & _doc.Form.Fields.Count.ToString() & " fields")
 
             For Each field In _doc.Form.Fields
-                If (field.Type = PDFFieldType.Button) Then
+                If (field.Type = Forms.PDFFieldType.PushButton) Then
                     button = DirectCast(_doc.Form.Fields(field.Name), PDFPushButtonField)
                 End If
 

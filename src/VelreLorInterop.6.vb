@@ -43,7 +43,7 @@ Partial Public Class VelreLorInterop
                         _field.Widgets(0).BorderStyle = pdf4vbFormFieldWidgets.DefaultBorderStyle
                         _field.Widgets(0).BorderColor = New O2S.Components.PDFView4NET.Graphics.PDFRgbColor(Color.Black)
                         _field.Widgets(0).BorderWidth = 0.5
-                    ElseIf _field.Type = PDFFieldType.ComboBox Then
+                    ElseIf _field.Type = Forms.PDFFieldType.ComboBox Then
                         _field.Widgets(0).BorderStyle = Annotations.PDFBorderStyle.Solid
                         _field.Widgets(0).BorderColor = New O2S.Components.PDFView4NET.Graphics.PDFRgbColor(Color.Transparent)
                         _field.Widgets(0).BorderWidth = 0.0

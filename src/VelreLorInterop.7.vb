@@ -11,6 +11,7 @@ Imports System.Drawing
 Imports System.Xml
 Imports System.ComponentModel
 Imports System.Configuration
+Imports System.Runtime.InteropServices
 
 Partial Public Class VelreLorInterop
     Inherits System.Windows.Forms.UserControl
@@ -87,16 +88,20 @@ Partial Public Class VelreLorInterop
 
     End Sub
 
-    Public Event OnFieldButtonPressed As OnFieldButtonPressedEventHandler
+    ' The host binds to the events late through IDispatch by DispId (event interface
+    ' __VelreLorInterop, Guid EventsId), so each DispId and each parameter order must stay fixed
+    ' or existing hosts lose or misroute events. Click and DblClick are DispIds 1 and 2.
+    <DispId(3)> Public Event OnFieldButtonPressed As OnFieldButtonPressedEventHandler
 
-    Public Event OnValidationFailure As OnValidationFailureEventHandler
+    <DispId(4)> Public Event OnValidationFailure As OnValidationFailureEventHandler
 
 
-    Public Event OnFormFieldEndEdit As OnFormFieldEndEditEventHandler
+    <DispId(5)> Public Event OnFormFieldEndEdit As OnFormFieldEndEditEventHandler
 
-    Public Event OnFieldValueChange As OnFieldValueChangeEventHandler
+    ' The flag comes before the key, unlike the other field events.
+    <DispId(6)> Public Event OnFieldValueChange As OnFieldValueChangeEventHandler
 
-    Public Event FieldKeyDown As FieldKeyDownEventHandler
+    <DispId(7)> Public Event FieldKeyDown As FieldKeyDownEventHandler
 
     Public Delegate Sub ClickEventHandler()
 

@@ -325,8 +325,8 @@ Partial Public Class VelreLorInterop
     'for an example on how to add Anything as an event
     'You may also use delegates as an option here.  
     'Please look at the associated C# Interop Source file.
-    Public Shadows Event Click As ClickEventHandler
-    Public Event DblClick As DblClickEventHandler
+    <DispId(1)> Public Shadows Event Click As ClickEventHandler
+    <DispId(2)> Public Event DblClick As DblClickEventHandler
 
     Private Sub InteropUserControl_Click(ByVal sender As Object, _
                                          ByVal e As EventArgs) Handles MyBase.Click

@@ -1,0 +1,82 @@
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The control as the example host creates it (a window with a docked VelreLorInterop), a copy of
+''' src/Forms in a temporary folder, and the answers to the control's modal boxes and dialogs.
+''' </summary>
+Public Class Host
+    Implements IDisposable
+
+    Public ReadOnly Window As New Form()
+    Public ReadOnly Control As New VelreLorInterop() With {.Dock = DockStyle.Fill}
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "velrelor-" & Guid.NewGuid().ToString("N"))
+    ''' <summary>The text of each message box the control showed, closed as a user would.</summary>
+    Public ReadOnly Messages As New List(Of String)
+    Public ReadOnly Events As New List(Of String)
+    ''' <summary>What the next file dialog gets typed into its file name box; Nothing cancels it.</summary>
+    Public FileAnswer As String
+    Private ReadOnly answerer As New Timer() With {.Interval = 100}
+
+    Public Sub New()
+        Directory.CreateDirectory(Folder)
+        Dim forms As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Forms")
+        For Each file As String In Directory.GetFiles(forms)
+            IO.File.Copy(file, Path.Combine(Folder, Path.GetFileName(file)))
+        Next
+        Window.Controls.Add(Control)
+        AddHandler Control.OnFormFieldEndEdit, Sub(key, value) Events.Add("OnFormFieldEndEdit " & key & "=" & value)
+        AddHandler Control.OnFieldValueChange, Sub(changed, key) Events.Add("OnFieldValueChange " & changed & " " & key)
+        AddHandler Control.FieldKeyDown, Sub(key, value) Events.Add("FieldKeyDown " & key & "=" & value)
+        AddHandler Control.OnValidationFailure, Sub(key, message) Events.Add("OnValidationFailure " & key & ": " & message)
+        AddHandler Control.OnFieldButtonPressed, Sub(key) Events.Add("OnFieldButtonPressed " & key)
+        AddHandler answerer.Tick, AddressOf Answer
+        answerer.Start()
+        Window.Show()
+    End Sub
+
+    Public Function FilePath(name As String) As String
+        Return Path.Combine(Folder, name)
+    End Function
+
+    ''' <summary>Lets the window handle its pending messages.</summary>
+    Public Sub Pump()
+        For i As Integer = 1 To 5
+            Application.DoEvents()
+        Next
+    End Sub
+
+    Private Sub Answer(sender As Object, e As EventArgs)
+        For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            Dim kind As String = open.GetType().Name
+            If kind = "MessageBoxForm" Then
+                Messages.Add(CStr(open.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(open)))
+                open.Close()
+            ElseIf TypeOf open Is PrintPreviewDialog Then
+                Events.Add("preview pages " & CType(open, PrintPreviewDialog).PrintPreviewControl.Rows)
+                open.Close()
+            ElseIf open.AcceptButton IsNot Nothing AndAlso open IsNot Window Then
+                ' A file dialog: type the name into its editable name box, then press its button.
+                Dim nameBox As ComboBox = AllControls(open).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+                If FileAnswer Is Nothing Then
+                    open.CancelButton.PerformClick()
+                Else
+                    nameBox.Text = FileAnswer
+                    open.AcceptButton.PerformClick()
+                End If
+            End If
+        Next
+    End Sub
+
+    Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        answerer.Stop()
+        Window.Close()
+        Window.Dispose()
+        Directory.Delete(Folder, True)
+    End Sub
+End Class
