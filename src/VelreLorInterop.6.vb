@@ -472,6 +472,7 @@ Partial Public Class VelreLorInterop
 
                         'return false because form field validation failed
                         ValidateFormFieldValue = False
+                        ValidationFailed(fieldKey, fieldValidations(fieldKey).Message)
                     End If
 
                 Else
@@ -510,6 +511,7 @@ Partial Public Class VelreLorInterop
                 End If
 
                 SetFieldValue(e.Field.Name, fieldvalue1)
+                FieldValueChange(True, e.Field.Name)
 
                 If (IsReadOnlyField(e.Field.Name) = False) Then
                     e.FieldWidget.BackColor = pdf4vbFormFieldWidgets.DefaultHighlightColor

@@ -206,7 +206,7 @@ Partial Public Class VelreLorInterop
 
 
     Private Sub pdfPageView_FieldClick(sender As Object, e As FieldClickEventArgs) Handles pdfView4NetDisplay.FieldClick
-
+        FieldButtonPressed(e.Field.Name)
     End Sub
 
     ''' <summary>

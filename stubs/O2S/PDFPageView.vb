@@ -1,6 +1,7 @@
 ' Plain stand-in for the O2S PDFView4NET viewer: no page content is drawn. It shows the current page as a
 ' white sheet scaled by Zoom and each shown widget of that page as a Windows Forms control that the user
-' can type into or click, raising FieldBeginEdit, FieldValidate, FieldEndEdit and FieldClick.
+' can type into or click, raising FieldBeginEdit, FieldValidate, FieldEndEdit and FieldClick. A check box
+' raises FieldBeginEdit alone before it turns: the control reports the new state from that event.
 Imports System.Collections.Generic
 Imports System.Drawing
 Imports System.Windows.Forms
@@ -53,11 +54,16 @@ Namespace O2S.Components.PDFView4NET
                 Return viewDocument
             End Get
             Set(value As PDFDocument)
-                If viewDocument IsNot Nothing Then RemoveHandler viewDocument.Changed, AddressOf DocumentChanged
+                If viewDocument IsNot Nothing Then
+                    RemoveHandler viewDocument.Changed, AddressOf DocumentChanged
+                    RemoveHandler viewDocument.Loaded, AddressOf DocumentLoaded
+                End If
                 viewDocument = value
-                If viewDocument IsNot Nothing Then AddHandler viewDocument.Changed, AddressOf DocumentChanged
-                currentPage = 0
-                ShowPage()
+                If viewDocument IsNot Nothing Then
+                    AddHandler viewDocument.Changed, AddressOf DocumentChanged
+                    AddHandler viewDocument.Loaded, AddressOf DocumentLoaded
+                End If
+                DocumentLoaded(Me, EventArgs.Empty)
             End Set
         End Property
 
@@ -132,6 +138,11 @@ Namespace O2S.Components.PDFView4NET
             If widgetControls.TryGetValue(widget, control) Then control.Focus()
         End Sub
 
+        Private Sub DocumentLoaded(sender As Object, e As EventArgs)
+            currentPage = 0
+            ShowPage()
+        End Sub
+
         Private Sub DocumentChanged(sender As Object, e As EventArgs)
             If updating Then Exit Sub
             For Each pair As KeyValuePair(Of PDFFieldWidget, Control) In widgetControls
@@ -143,11 +154,13 @@ Namespace O2S.Components.PDFView4NET
         Private Sub ShowPage()
             If updating Then Exit Sub
             sheet.SuspendLayout()
-            For Each control As Control In widgetControls.Values
+            ' The old boxes go without ending an edit: their fields may belong to a document no longer shown.
+            Dim oldControls As New List(Of Control)(widgetControls.Values)
+            widgetControls.Clear()
+            For Each control As Control In oldControls
                 control.Dispose()
             Next
-            widgetControls.Clear()
-            Dim shown As Boolean = viewDocument IsNot Nothing AndAlso viewDocument.Pages.Count > 0
+            Dim shown As Boolean = viewDocument IsNot Nothing AndAlso viewDocument.Pages IsNot Nothing AndAlso viewDocument.Pages.Count > 0
             sheet.Visible = shown
             If shown Then
                 Dim page As PDFPage = viewDocument.Pages(currentPage)
@@ -157,6 +170,7 @@ Namespace O2S.Components.PDFView4NET
                     For Each widget As PDFFieldWidget In field.Widgets
                         If widget.PageIndex <> currentPage Then Continue For
                         Dim control As Control = NewWidgetControl(field, widget)
+                        control.Name = field.Name
                         control.Bounds = New Rectangle(CInt(widget.Rect.X * scale), CInt((page.Height - widget.Rect.Bottom) * scale),
                                                        CInt(widget.Rect.Width * scale), CInt(widget.Rect.Height * scale))
                         widgetControls(widget) = control
@@ -175,7 +189,6 @@ Namespace O2S.Components.PDFView4NET
                     AddHandler box.Click, Sub()
                                               RaiseEvent FieldBeginEdit(Me, New FieldEditEventArgs(field, widget))
                                               CType(field, PDFCheckBoxField).Checked = Not CType(field, PDFCheckBoxField).Checked
-                                              RaiseEvent FieldEndEdit(Me, New FieldEditEventArgs(field, widget))
                                           End Sub
                     Return box
                 Case PDFFieldType.PushButton
@@ -189,6 +202,7 @@ Namespace O2S.Components.PDFView4NET
                     Dim edit As Control = If(field.Type = PDFFieldType.ComboBox, New ComboBox(), CType(New TextBox() With {.BorderStyle = BorderStyle.FixedSingle}, Control))
                     AddHandler edit.Enter, Sub() RaiseEvent FieldBeginEdit(Me, New FieldEditEventArgs(field, widget))
                     AddHandler edit.Leave, Sub()
+                                               If Not widgetControls.ContainsValue(edit) Then Exit Sub
                                                RaiseEvent FieldValidate(Me, New FieldValidateEventArgs(field, widget))
                                                field.Value = edit.Text
                                                RaiseEvent FieldEndEdit(Me, New FieldEditEventArgs(field, widget))

@@ -56,10 +56,12 @@ Namespace O2S.Components.PDFView4NET
 
     Public Class PDFDocument
         Private pdf As PdfSharp.Pdf.PdfDocument
-        Private fieldList As New List(Of PDFField)
+        Private fieldList As List(Of PDFField)
 
         ''' <summary>Raised when code changes a field or widget, so that the viewer shows it.</summary>
         Friend Event Changed As EventHandler
+        ''' <summary>Raised when a PDF is loaded into the document, also after a viewer was given it.</summary>
+        Friend Event Loaded As EventHandler
 
         Shared Sub New()
             If PdfSharp.Fonts.GlobalFontSettings.FontResolver Is Nothing Then
@@ -80,13 +82,24 @@ Namespace O2S.Components.PDFView4NET
         End Sub
 
         Public Sub Load(stream As Stream)
+            Dim pageList As New List(Of PDFPage)
+            fieldList = Open(stream)
+            For i As Integer = 0 To pdf.Pages.Count - 1
+                pageList.Add(New PDFPage(Me, i, pdf.Pages(i).Width.Point, pdf.Pages(i).Height.Point))
+            Next
+            Form = New PDFForm(fieldList)
+            Pages = New PDFPageCollection(pageList)
+            RaiseEvent Loaded(Me, EventArgs.Empty)
+        End Sub
+
+        ''' <summary>Opens a copy of the stream (read from its start) with PDFsharp and reads its fields.</summary>
+        Private Function Open(stream As Stream) As List(Of PDFField)
             Dim copy As New MemoryStream()
             stream.Position = 0
             stream.CopyTo(copy)
             copy.Position = 0
             pdf = PdfReader.Open(copy, PdfDocumentOpenMode.Modify)
             Dim pageOf As New Dictionary(Of PdfDictionary, Integer)
-            Dim pageList As New List(Of PDFPage)
             For i As Integer = 0 To pdf.Pages.Count - 1
                 Dim annots As PdfArray = pdf.Pages(i).Elements.GetArray("/Annots")
                 If annots IsNot Nothing Then
@@ -95,16 +108,14 @@ Namespace O2S.Components.PDFView4NET
                         If widget IsNot Nothing Then pageOf(widget) = i
                     Next
                 End If
-                pageList.Add(New PDFPage(Me, i, pdf.Pages(i).Width.Point, pdf.Pages(i).Height.Point))
             Next
-            fieldList.Clear()
+            Dim fields As New List(Of PDFField)
             Dim acroForm As PdfDictionary = pdf.Internals.Catalog.Elements.GetDictionary("/AcroForm")
-            If acroForm IsNot Nothing Then ReadFields(acroForm.Elements.GetArray("/Fields"), "", pageOf)
-            Form = New PDFForm(fieldList)
-            Pages = New PDFPageCollection(pageList)
-        End Sub
+            If acroForm IsNot Nothing Then ReadFields(acroForm.Elements.GetArray("/Fields"), "", pageOf, fields)
+            Return fields
+        End Function
 
-        Private Sub ReadFields(fields As PdfArray, prefix As String, pageOf As Dictionary(Of PdfDictionary, Integer))
+        Private Sub ReadFields(fields As PdfArray, prefix As String, pageOf As Dictionary(Of PdfDictionary, Integer), into As List(Of PDFField))
             If fields Is Nothing Then Exit Sub
             For Each item As PdfItem In fields.Elements
                 Dim dict As PdfDictionary = TryCast(Resolve(item), PdfDictionary)
@@ -119,7 +130,7 @@ Namespace O2S.Components.PDFView4NET
                     Next
                 End If
                 If kidFields Then
-                    ReadFields(kids, name & ".", pageOf)
+                    ReadFields(kids, name & ".", pageOf, into)
                     Continue For
                 End If
                 Dim field As PDFField = PDFField.Create(Me, dict, name)
@@ -136,7 +147,7 @@ Namespace O2S.Components.PDFView4NET
                     pageOf.TryGetValue(widgetDict, page)
                     field.Widgets.Add(New PDFFieldWidget(field, widgetDict, page))
                 Next
-                fieldList.Add(field)
+                into.Add(field)
             Next
         End Sub
 
@@ -158,7 +169,17 @@ Namespace O2S.Components.PDFView4NET
             Next
             Dim acroForm As PdfDictionary = pdf.Internals.Catalog.Elements.GetDictionary("/AcroForm")
             If acroForm IsNot Nothing Then acroForm.Elements.SetBoolean("/NeedAppearances", True)
-            pdf.Save(stream, False)
+            Dim saved As New MemoryStream()
+            pdf.Save(saved, False)
+            saved.WriteTo(stream)
+            ' PDFsharp saves a document once: the fields go on with a fresh copy of what was saved.
+            Dim fresh As List(Of PDFField) = Open(saved)
+            For i As Integer = 0 To fieldList.Count - 1
+                fieldList(i).Dict = fresh(i).Dict
+                For j As Integer = 0 To fieldList(i).Widgets.Count - 1
+                    fieldList(i).Widgets(j).Dict = fresh(i).Widgets(j).Dict
+                Next
+            Next
         End Sub
 
         Friend Sub NotifyChanged()
@@ -290,7 +311,7 @@ Namespace O2S.Components.PDFView4NET.Forms
 
     Public Class PDFField
         Friend ReadOnly Document As PDFDocument
-        Friend ReadOnly Dict As PdfDictionary
+        Friend Dict As PdfDictionary
         Private ReadOnly fieldName As String
         Private ReadOnly fieldType As PDFFieldType
         Private isReadOnly As Boolean
@@ -490,7 +511,7 @@ Namespace O2S.Components.PDFView4NET.Forms
 
     Public Class PDFFieldWidget
         Friend ReadOnly Field As PDFField
-        Friend ReadOnly Dict As PdfDictionary
+        Friend Dict As PdfDictionary
         Friend ReadOnly PageIndex As Integer
         ''' <summary>The widget's rectangle in PDF points, origin at the bottom left of the page.</summary>
         Friend ReadOnly Rect As RectangleF

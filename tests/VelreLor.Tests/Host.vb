@@ -11,6 +11,8 @@ Public Class Host
 
     Public ReadOnly Window As New Form()
     Public ReadOnly Control As New VelreLorInterop() With {.Dock = DockStyle.Fill}
+    ''' <summary>A box of the host's own on the window, where focus goes when a field is left.</summary>
+    Public ReadOnly HostBox As New TextBox() With {.Dock = DockStyle.Bottom}
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "velrelor-" & Guid.NewGuid().ToString("N"))
     ''' <summary>The text of each message box the control showed, closed as a user would.</summary>
     Public ReadOnly Messages As New List(Of String)
@@ -26,6 +28,7 @@ Public Class Host
             IO.File.Copy(file, Path.Combine(Folder, Path.GetFileName(file)))
         Next
         Window.Controls.Add(Control)
+        Window.Controls.Add(HostBox)
         AddHandler Control.OnFormFieldEndEdit, Sub(key, value) Events.Add("OnFormFieldEndEdit " & key & "=" & value)
         AddHandler Control.OnFieldValueChange, Sub(changed, key) Events.Add("OnFieldValueChange " & changed & " " & key)
         AddHandler Control.FieldKeyDown, Sub(key, value) Events.Add("FieldKeyDown " & key & "=" & value)
@@ -46,6 +49,54 @@ Public Class Host
             Application.DoEvents()
         Next
     End Sub
+
+    Public ReadOnly Property Viewer As O2S.Components.PDFView4NET.PDFPageView
+        Get
+            Return Control.Controls.OfType(Of O2S.Components.PDFView4NET.PDFPageView)().First()
+        End Get
+    End Property
+
+    ''' <summary>The box the viewer shows for a field of the current page, or Nothing.</summary>
+    Public Function Box(name As String) As Control
+        Return AllControls(Viewer).FirstOrDefault(Function(c) c.Name = name)
+    End Function
+
+    ''' <summary>Types the text into a field's box and leaves it for the host's box, as a user would.</summary>
+    Public Sub Type(name As String, text As String)
+        Dim edit As Control = Box(name)
+        edit.Focus()
+        Pump()
+        edit.Text = text
+        HostBox.Focus()
+        Pump()
+    End Sub
+
+    ''' <summary>Clicks a field's check box or button, as a user would.</summary>
+    Public Sub Click(name As String)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Box(name), {EventArgs.Empty})
+        Pump()
+    End Sub
+
+    ''' <summary>A field's value as PDFsharp reads it from a file: the text, or the check box state's name.</summary>
+    Public Shared Function PdfValue(file As String, name As String) As String
+        Using pdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(file, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            Dim field As PdfSharp.Pdf.PdfDictionary = pdf.AcroForm.Fields(name)
+            Dim value As PdfSharp.Pdf.PdfItem = field.Elements("/V")
+            Return If(TypeOf value Is PdfSharp.Pdf.PdfName, value.ToString(), field.Elements.GetString("/V"))
+        End Using
+    End Function
+
+    ''' <summary>A copy of the current-year W-4 whose first check box is the push button SpecifyBalanceDue.</summary>
+    Public Function ButtonForm() As String
+        Dim file As String = FilePath("Button.pdf")
+        Using pdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(FilePath("W4_CurrentYear.pdf"), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify)
+            Dim button As PdfSharp.Pdf.PdfDictionary = pdf.AcroForm.Fields("taxpayerNameDiffers_CurrentYear")
+            button.Elements.SetString("/T", "SpecifyBalanceDue")
+            button.Elements.SetInteger("/Ff", 65536)
+            pdf.Save(file)
+        End Using
+        Return file
+    End Function
 
     Private Sub Answer(sender As Object, e As EventArgs)
         For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
