@@ -19,6 +19,8 @@ Public Class Host
     Public ReadOnly Events As New List(Of String)
     ''' <summary>What the next file dialog gets typed into its file name box; Nothing cancels it.</summary>
     Public FileAnswer As String
+    ''' <summary>Run when a print preview shows, before it is printed and closed.</summary>
+    Public OnPreview As Action
     Private ReadOnly answerer As New Timer() With {.Interval = 100}
 
     Public Sub New()
@@ -105,7 +107,11 @@ Public Class Host
                 Messages.Add(CStr(open.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(open)))
                 open.Close()
             ElseIf TypeOf open Is PrintPreviewDialog Then
-                Events.Add("preview pages " & CType(open, PrintPreviewDialog).PrintPreviewControl.Rows)
+                ' The user prints what the preview shows, to the default printer, and closes it.
+                OnPreview?.Invoke()
+                Dim document As Drawing.Printing.PrintDocument = CType(open, PrintPreviewDialog).Document
+                document.PrintController = New Drawing.Printing.StandardPrintController()
+                document.Print()
                 open.Close()
             ElseIf open.AcceptButton IsNot Nothing AndAlso open IsNot Window Then
                 ' A file dialog: type the name into its editable name box, then press its button.
@@ -119,6 +125,26 @@ Public Class Host
             End If
         Next
     End Sub
+
+    ''' <summary>Runs a print to the CUPS printer PDF and gives the text of the file cups-pdf writes under ~/PDF.</summary>
+    Public Shared Function Printed(print As Action) As String
+        Dim output As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
+        Directory.CreateDirectory(output)
+        Dim before As String() = Directory.GetFiles(output)
+        print()
+        For i As Integer = 1 To 60
+            Threading.Thread.Sleep(500)
+            Dim made As String = Directory.GetFiles(output).Except(before).FirstOrDefault()
+            If made IsNot Nothing Then
+                Threading.Thread.Sleep(1000)
+                Dim start As New Diagnostics.ProcessStartInfo("pdftotext", ControlChars.Quote & made & ControlChars.Quote & " -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+                Using reader As Diagnostics.Process = Diagnostics.Process.Start(start)
+                    Return reader.StandardOutput.ReadToEnd()
+                End Using
+            End If
+        Next
+        Return Nothing
+    End Function
 
     Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
