@@ -91,6 +91,9 @@ Public Class Host
     ''' <summary>A copy of the current-year W-4 whose first check box is the push button SpecifyBalanceDue.</summary>
     Public Function ButtonForm() As String
         Dim file As String = FilePath("Button.pdf")
+        If PdfSharp.Fonts.GlobalFontSettings.FontResolver Is Nothing Then
+            PdfSharp.Fonts.GlobalFontSettings.FontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
+        End If
         Using pdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(FilePath("W4_CurrentYear.pdf"), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify)
             Dim button As PdfSharp.Pdf.PdfDictionary = pdf.AcroForm.Fields("taxpayerNameDiffers_CurrentYear")
             button.Elements.SetString("/T", "SpecifyBalanceDue")
