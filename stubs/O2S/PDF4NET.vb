@@ -174,11 +174,7 @@ Namespace O2S.Components.PDF4NET.PDFFile
             Dim fields As New PdfArray(merged)
             Dim acroForm As New PdfDictionary(merged)
             For Each input As Stream In inputs
-                Dim copy As New MemoryStream()
-                input.Position = 0
-                input.CopyTo(copy)
-                copy.Position = 0
-                Using source As PdfSharp.Pdf.PdfDocument = PdfReader.Open(copy, PdfDocumentOpenMode.Import)
+                Using source As PdfSharp.Pdf.PdfDocument = PDFView4NET.PDFDocument.OpenFromStart(input, PdfDocumentOpenMode.Import)
                     Dim sourceForm As PdfDictionary = source.Internals.Catalog.Elements.GetDictionary("/AcroForm")
                     For Each page As PdfPage In source.Pages
                         Dim added As PdfPage = merged.AddPage(page)

@@ -94,11 +94,7 @@ Namespace O2S.Components.PDFView4NET
 
         ''' <summary>Opens a copy of the stream (read from its start) with PDFsharp and reads its fields.</summary>
         Private Function Open(stream As Stream) As List(Of PDFField)
-            Dim copy As New MemoryStream()
-            stream.Position = 0
-            stream.CopyTo(copy)
-            copy.Position = 0
-            pdf = PdfReader.Open(copy, PdfDocumentOpenMode.Modify)
+            pdf = OpenFromStart(stream, PdfDocumentOpenMode.Modify)
             Dim pageOf As New Dictionary(Of PdfDictionary, Integer)
             For i As Integer = 0 To pdf.Pages.Count - 1
                 Dim annots As PdfArray = pdf.Pages(i).Elements.GetArray("/Annots")
@@ -113,6 +109,15 @@ Namespace O2S.Components.PDFView4NET
             Dim acroForm As PdfDictionary = pdf.Internals.Catalog.Elements.GetDictionary("/AcroForm")
             If acroForm IsNot Nothing Then ReadFields(acroForm.Elements.GetArray("/Fields"), "", pageOf, fields)
             Return fields
+        End Function
+
+        ''' <summary>Opens a copy of the stream with PDFsharp, read from position 0 wherever the stream stands.</summary>
+        Friend Shared Function OpenFromStart(stream As Stream, mode As PdfDocumentOpenMode) As PdfSharp.Pdf.PdfDocument
+            Dim copy As New MemoryStream()
+            stream.Position = 0
+            stream.CopyTo(copy)
+            copy.Position = 0
+            Return PdfReader.Open(copy, mode)
         End Function
 
         Private Sub ReadFields(fields As PdfArray, prefix As String, pageOf As Dictionary(Of PdfDictionary, Integer), into As List(Of PDFField))
