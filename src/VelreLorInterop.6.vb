@@ -522,6 +522,7 @@ Partial Public Class VelreLorInterop
                 ' Cleared so a formatted value from this field cannot be applied to the next field
                 ' edited.
                 Me._formattedFiledValue = String.Empty
+                _isValidField = True
             End If
 
             fieldValue = e.Field.Value

@@ -20,6 +20,7 @@ Public Class EditTests
     Public Sub APlainFormWritesTheHostsResultToTheCopies()
         Using host As New Host()
             AddHandler host.Control.FieldKeyDown, Sub(key, value)
+                                                      If Not key.Contains("SSN") Then Return
                                                       Dim formatted As String = host.Control.FormatFieldValue(key, value, PDFFormatField.SSNFormat)
                                                       host.Control.ValidateFieldValue(key, formatted, PDFValidateField.SSN)
                                                   End Sub
@@ -28,8 +29,11 @@ Public Class EditTests
             Assert.Equal("123-45-6789", host.Control.GetFieldValue("1040ESClientSSN_4"))
             host.Type("1040ESClientSSN_1", "12")
             Assert.Equal("", host.Control.GetFieldValue("1040ESClientSSN_2"))
+            host.Type("1040ESAddress_1", "9 Oak Rd")
+            Assert.Equal("9 Oak Rd", host.Control.GetFieldValue("1040ESAddress_4"))
             Assert.Equal({"FieldKeyDown 1040ESClientSSN_1=123456789", "OnFieldValueChange True 1040ESClientSSN_1",
-                          "FieldKeyDown 1040ESClientSSN_1=12", "OnFieldValueChange True 1040ESClientSSN_1"}, host.Events)
+                          "FieldKeyDown 1040ESClientSSN_1=12", "OnFieldValueChange True 1040ESClientSSN_1",
+                          "FieldKeyDown 1040ESAddress_1=9 Oak Rd", "OnFieldValueChange True 1040ESAddress_1"}, host.Events)
             Assert.Equal({"Invalid Format: ###-##-####"}, host.Messages)
         End Using
     End Sub
