@@ -67,7 +67,7 @@ Inherits UserControl
         ' "1040ESSpouseSSN_", which matches the copies "_1" to "_4".
         Dim fieldNameSearchStr As String = _fieldKey.Substring(0, _fieldKey.Length - 1)
 
-        Dim groupingFieldForTextBox As List(Of O2S.Components.PDF4NET.Forms.PDFField) = (From fld In groupField Where fld.Name.Contains(fieldNameSearchStr)).ToList()
+        Dim groupingFieldForTextBox As List(Of O2S.Components.PDF4NET.Forms.PDFField) = (From fld In groupField Where fld.Name.StartsWith(fieldNameSearchStr) AndAlso fld.Name.Length = _fieldKey.Length AndAlso Char.IsDigit(fld.Name.Last())).ToList()
 
         Trace.WriteLine($"entering SetFieldText(""{_fieldKey}"",""{_fieldValue}"")...")
         Try
@@ -83,9 +83,9 @@ Inherits UserControl
                         _fieldValue = FormatPDFValue(_fieldKey, _fieldValue)
                         Dim fieldvalidate As Boolean = ValidateField(_fieldKey, _fieldValue)
                         If fieldvalidate Then
-                            ' When more than one field contains the prefix, the value goes to
-                            ' every view field named prefix plus 1 up to the match count. The
-                            ' copies must therefore be numbered from 1 with no gaps.
+                            ' When more than one field is named the prefix and a digit, the value
+                            ' goes to every view field named prefix plus 1 up to the match count.
+                            ' The copies must therefore be numbered from 1 with no gaps.
                             If groupingFieldForTextBox.Count > 1 Then
                                 For i = 1 To groupingFieldForTextBox.Count
                                     _textBoxField.Value = Nothing
@@ -178,17 +178,20 @@ Inherits UserControl
                 Dim _fileStream As FileStream
                 ' FileMode.Create overwrites an existing file of the same name.
                 _fileStream = New FileStream(_combinePath, FileMode.Create)
-                pdfView4NetDisplay.Document.Save(_fileStream)
-                _fileStream.Close()
-                _fileStream.Dispose()
-                Select Case tempFileName.Replace(".PDF", "")
-                    Case "1040ES"
-                        HighlightPDFFormFields(_pgmdirPath, ITPForms.ES1040, PDFFillFields.Fill)
-                    Case "1041ES"
-                        HighlightPDFFormFields(_pgmdirPath, ITPForms.ES1041, PDFFillFields.Fill)
-                    Case "W4"
-                        HighlightPDFFormFields(_pgmdirPath, ITPForms.W4, PDFFillFields.Fill)
-                End Select
+                Try
+                    pdfView4NetDisplay.Document.Save(_fileStream)
+                Finally
+                    _fileStream.Close()
+                    _fileStream.Dispose()
+                    Select Case tempFileName.Replace(".PDF", "")
+                        Case "1040ES"
+                            HighlightPDFFormFields(_pgmdirPath, ITPForms.ES1040, PDFFillFields.Fill)
+                        Case "1041ES"
+                            HighlightPDFFormFields(_pgmdirPath, ITPForms.ES1041, PDFFillFields.Fill)
+                        Case "W4"
+                            HighlightPDFFormFields(_pgmdirPath, ITPForms.W4, PDFFillFields.Fill)
+                    End Select
+                End Try
             Else
                 MsgBox("Unable to save the pdf", MsgBoxStyle.Exclamation, _errorMessageTitle)
             End If

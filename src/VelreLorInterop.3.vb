@@ -290,7 +290,7 @@ Partial Public Class VelreLorInterop
                 'use local pattern file to validate the fields
                 If fieldValidations Is Nothing Then Return True
 
-                Trace.WriteLine("found PDFFormType - {0}", _pdfFormType.ToString())
+                Trace.WriteLine(String.Format("found PDFFormType - {0}", _pdfFormType.ToString()))
 
                 'check for field in pattern file
                 If fieldValidations.ContainsKey(fieldKey) Then

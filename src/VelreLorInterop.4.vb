@@ -120,6 +120,7 @@ Partial Public Class VelreLorInterop
                 fs = New FileStream(tempFilePath, FileMode.Open, FileAccess.Read)
                 br = New BinaryReader(fs)
                 filedata = br.ReadBytes(file_Length)
+                fs.Close()
                 ms_Temp = New MemoryStream(filedata, 0, filedata.Length)
                 ms_Temp.Write(filedata, 0, filedata.Length)
 
@@ -129,7 +130,6 @@ Partial Public Class VelreLorInterop
 
                 tmpdocument.Load(ms_Temp)
                 Me.pdfView4NetDisplay.Document = tmpdocument
-                fs.Close()
 
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, _errorMessageTitle)
@@ -530,6 +530,7 @@ Partial Public Class VelreLorInterop
                 fs = New FileStream(_file, FileMode.Open, FileAccess.Read)
                 br = New BinaryReader(fs)
                 filedata = br.ReadBytes(file_Length)
+                fs.Close()
                 ms = New MemoryStream(filedata, 0, filedata.Length)
                 ms.Write(filedata, 0, filedata.Length)
                 buffers.Add(ms)
@@ -599,6 +600,7 @@ Partial Public Class VelreLorInterop
                 fs = New FileStream(_file, FileMode.Open, FileAccess.Read)
                 br = New BinaryReader(fs)
                 filedata = br.ReadBytes(file_Length)
+                fs.Close()
                 ms = New MemoryStream(filedata, 0, filedata.Length)
                 ms.Write(filedata, 0, filedata.Length)
                 buffers.Add(ms)

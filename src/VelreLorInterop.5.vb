@@ -23,11 +23,11 @@ Partial Public Class VelreLorInterop
         Try
             Dim _fields = PDFView4NetDisplay.Document.Form.Fields.ToList()
             ' The key minus its last character names a group. Example: "SSN2" gives prefix "SSN",
-            ' and with SSN1 to SSN3 present all three receive the value. Group keys must run 1 to
-            ' Count with no gaps. An empty key makes Substring throw, which ends in the message
-            ' box.
+            ' and with SSN1 to SSN3 present all three receive the value. Only keys as long as the
+            ' given one that end in a digit belong to the group, and they must run 1 to Count with
+            ' no gaps. An empty key makes Substring throw, which ends in the message box.
             Dim fieldKeyPrefix = _fieldKey.Substring(0, _fieldKey.Length - 1)
-            Dim _filerFields = _fields.Where(Function(x) x.Key.StartsWith(fieldKeyPrefix)).ToList() 'retrieve all filer fields with same starting key
+            Dim _filerFields = _fields.Where(Function(x) x.Key.StartsWith(fieldKeyPrefix) AndAlso x.Key.Length = _fieldKey.Length AndAlso Char.IsDigit(x.Key.Last())).ToList() 'retrieve the numbered filer fields with same starting key
 
             ' A field that is not a text box fails at this cast and ends in the message box rather
             ' than being skipped.
@@ -233,7 +233,7 @@ Partial Public Class VelreLorInterop
                             Trace.WriteLine("AMOUNT -> " & number)
                             ' Rounds to whole units. Example: "$1,234.56" becomes "1234.56", then
                             ' "1,235".
-                            formattedFieldValue = Double.Parse(number).ToString("N0", CultureInfo.InvariantCulture) 'remove + add seperators
+                            formattedFieldValue = Double.Parse(number, CultureInfo.InvariantCulture).ToString("N0", CultureInfo.InvariantCulture) 'remove + add seperators
 
                         End If
                     End If
@@ -245,7 +245,7 @@ Partial Public Class VelreLorInterop
                             Trace.WriteLine("DECIMAL -> " & number)
                             ' "N" with the invariant culture always gives two decimals. Example:
                             ' "1234.5" becomes "1,234.50".
-                            formattedFieldValue = Double.Parse(number).ToString("N", CultureInfo.InvariantCulture)
+                            formattedFieldValue = Double.Parse(number, CultureInfo.InvariantCulture).ToString("N", CultureInfo.InvariantCulture)
                         End If
                     End If
 
@@ -254,7 +254,7 @@ Partial Public Class VelreLorInterop
                         Dim number As String = ExtractNumbersFromString(_fieldValue) 'remove all characters but dot (.)
                         If Not String.IsNullOrEmpty(number) Then
                             Trace.WriteLine("DECIMAL -> " & number)
-                            formattedFieldValue = Double.Parse(number).ToString("N", CultureInfo.InvariantCulture) 'remove + add seperators
+                            formattedFieldValue = Double.Parse(number, CultureInfo.InvariantCulture).ToString("N", CultureInfo.InvariantCulture) 'remove + add seperators
                         End If
                     End If
 
@@ -293,8 +293,7 @@ Partial Public Class VelreLorInterop
 
                 Case "SSN" ' xxx-xx-xxxx
                     If Not String.IsNullOrEmpty(_fieldValue) Then
-                        ' Hyphens survive extraction here and count toward the nine characters.
-                        rawValue = ExtractSSNFromString(_fieldValue)
+                        rawValue = ExtractDigitsFromString(_fieldValue)
                         If rawValue.Length > 9 Then rawValue = rawValue.Substring(0, 9)
                         If rawValue.Length = 9 Then
                             rawValue = String.Format("{0}-{1}-{2}", rawValue.Substring(0, 3), rawValue.Substring(3, 2), rawValue.Substring(5))
@@ -314,7 +313,7 @@ Partial Public Class VelreLorInterop
                     End If
                 Case "EIN" 'xx-xxxxxxx
                     If Not String.IsNullOrEmpty(_fieldValue) Then
-                        rawValue = ExtractSSNFromString(_fieldValue)
+                        rawValue = ExtractDigitsFromString(_fieldValue)
                         If rawValue.Length > 9 Then rawValue = rawValue.Substring(0, 9)
                         If rawValue.Length = 9 Then
                             rawValue = String.Format("{0}-{1}", rawValue.Substring(0, 2), rawValue.Substring(2))
@@ -410,7 +409,7 @@ Partial Public Class VelreLorInterop
 
                                 ' The duplicate check ignores case and surrounding spaces. The
                                 ' DISTINCT case below ignores case only.
-                                If fieldValue.ToLower.Trim.Equals(secondaryValue.ToLower.Trim) Then
+                                If fieldValue.ToLower.Trim.Equals(secondaryValue?.ToLower.Trim) Then
                                     _isValidField = False
                                     MsgBox("TaxPayer and Spouse SSN cannot be same: " & fieldValue, MsgBoxStyle.Exclamation, _errorMessageTitle)
                                 End If
@@ -449,7 +448,7 @@ Partial Public Class VelreLorInterop
                         Dim secondaryValue = GetFieldValue(distinctKey)
 
                         ' The message text names SSNs whatever the fields compared.
-                        If String.Equals(fieldValue.ToLower(), secondaryValue.ToLower()) Then
+                        If String.Equals(fieldValue.ToLower(), secondaryValue?.ToLower()) Then
                             _isValidField = False
                             MsgBox("TaxPayer and Spouse SSN cannot be same: " & fieldValue, MsgBoxStyle.Exclamation, _errorMessageTitle)
                         End If
@@ -470,9 +469,9 @@ Partial Public Class VelreLorInterop
 
     ''' <summary>
     ''' Fields are paired by position in sorted key order, not by name, so both pages must list
-    ''' their fields in matching key order. Only non-push-button fields with a non-empty value are
-    ''' collected on either page, and the target page needs at least as many of them as the source,
-    ''' or the index lookup throws. No Try here, so errors reach the caller.
+    ''' their fields in matching key order. All fields but push buttons are paired, only source fields
+    ''' with a value are copied, and the target page needs at least as many fields as the source, or
+    ''' the index lookup throws. No Try here, so errors reach the caller.
     ''' </summary>
     Public Sub CopyData(ByVal copyFromPageIndex As Int32, ByVal copyToPageIndex As Int32)
         Trace.WriteLine("entering CopyData...")
@@ -487,7 +486,7 @@ Partial Public Class VelreLorInterop
 
         ' ToDictionary throws if two fields on the page share a key.
         Dim fromPageInputFieldsWithValues As Dictionary(Of String, String) = fromPageFields.Where(Function(x) x.Type <> O2S.Components.PDFView4NET.Forms.PDFFieldType.PushButton AndAlso Not String.IsNullOrEmpty(CStr(x.Value))).ToDictionary(Function(x) x.Key, Function(x) CStr(x.Value))
-        Dim fromPageInputFieldsKeys As List(Of String) = fromPageInputFieldsWithValues.Keys.ToList()
+        Dim fromPageInputFieldsKeys As List(Of String) = fromPageFields.Where(Function(x) x.Type <> O2S.Components.PDFView4NET.Forms.PDFFieldType.PushButton).Select(Function(x) x.Key).ToList()
         fromPageInputFieldsKeys.Sort()
 
 
@@ -498,7 +497,7 @@ Partial Public Class VelreLorInterop
             Next
         End With
 
-        Dim toPageInputFieldsWithValues As Dictionary(Of String, String) = toPageFields.Where(Function(x) x.Type <> O2S.Components.PDFView4NET.Forms.PDFFieldType.PushButton AndAlso Not String.IsNullOrEmpty(CStr(x.Value))).ToDictionary(Function(x) x.Key, Function(x) CStr(x.Value))
+        Dim toPageInputFieldsWithValues As Dictionary(Of String, String) = toPageFields.Where(Function(x) x.Type <> O2S.Components.PDFView4NET.Forms.PDFFieldType.PushButton).ToDictionary(Function(x) x.Key, Function(x) CStr(x.Value))
         Dim toPageInputFieldsKeys As List(Of String) = toPageInputFieldsWithValues.Keys.ToList()
         toPageInputFieldsKeys.Sort()
 

@@ -78,14 +78,17 @@ Partial Public Class VelreLorInterop
             Next
 
             Dim fs = New System.IO.FileStream(fullPath, System.IO.FileMode.Create)
-            pdfView4NetDisplay.Document.Save(fs)
-            fs.Close()
-            fs.Dispose()
+            Try
+                pdfView4NetDisplay.Document.Save(fs)
+            Finally
+                fs.Close()
+                fs.Dispose()
 
-            'Now Set the Highlight Color, otherwise the field will not look as it should
-            For Each _from_Field As String In typeHiglightcolor_field
-                SetFieldHighlightColor(_from_Field, PDFFillFields.Fill, 0)
-            Next
+                'Now Set the Highlight Color, otherwise the field will not look as it should
+                For Each _from_Field As String In typeHiglightcolor_field
+                    SetFieldHighlightColor(_from_Field, PDFFillFields.Fill, 0)
+                Next
+            End Try
         End If
     End Sub
 
@@ -184,6 +187,8 @@ Partial Public Class VelreLorInterop
 
             If f.ShowDialog = DialogResult.OK Then
                 fname = f.FileName
+            Else
+                Exit Sub
             End If
 
             ' The previously opened render file is released before the field is replaced.
@@ -192,6 +197,7 @@ Partial Public Class VelreLorInterop
             End If
             pdfFile = O2S.Components.PDFRender4NET.PDFFile.Open(fname)
             PrintPreviewDialog.ShowDialog()
+            pdfFile.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, _errorMessageTitle)
         End Try
@@ -229,8 +235,9 @@ Partial Public Class VelreLorInterop
             PrintPreviewDialog.PrintPreviewControl.Zoom = 2
             PrintPreviewDialog.ShowDialog()
 
-            ' ShowDialog is modal, so the temp file is deleted only after the preview window
-            ' closes.
+            ' ShowDialog is modal, so the render file is released and the temp file deleted only
+            ' after the preview window closes.
+            pdfFile.Dispose()
             File.Delete(tempFileName)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, _errorMessageTitle)
@@ -276,7 +283,7 @@ Partial Public Class VelreLorInterop
                 End If
 
                 ' The file is opened for the duration of Print and disposed right after it
-                ' returns.
+                ' returns or fails.
                 pdfFile = O2S.Components.PDFRender4NET.PDFFile.Open(printFileName)
                 pdfFile.SerialNumber = pdf4viewNet_serialNumber
 
@@ -287,9 +294,11 @@ Partial Public Class VelreLorInterop
                 ' start the printing process
                 AddHandler document.PrintPage, AddressOf printDocument_PrintPage
 
-                document.Print()
-
-                pdfFile.Dispose()
+                Try
+                    document.Print()
+                Finally
+                    pdfFile.Dispose()
+                End Try
             End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, _errorMessageTitle)
@@ -429,7 +438,7 @@ Partial Public Class VelreLorInterop
         End If
 
         'this is to avoid validation for check box types.
-        If pdfView4NetDisplay.Document.Form.Fields(fieldKey).Type = PDFFieldType.CheckBox Then
+        If pdfView4NetDisplay.Document.Form.Fields(fieldKey)?.Type = PDFFieldType.CheckBox Then
             Trace.WriteLine("INFO:  skipping form field validation for checkbox.")
             Exit Function
         End If

@@ -229,8 +229,8 @@ Partial Public Class VelreLorInterop
     End Function
 
     ''' <summary>
-    ''' Writes to the executable's own config file. Only ConfigurationErrorsException is caught, so
-    ''' other failures, such as file access errors, reach the caller.
+    ''' Writes to the executable's own config file. A ConfigurationErrorsException is shown in the
+    ''' message box; other failures reach the caller.
     ''' </summary>
     Public Sub AddUpdateAppSettings(key As String, value As String)
         Try
@@ -254,7 +254,7 @@ Partial Public Class VelreLorInterop
             System.Configuration.ConfigurationManager.RefreshSection(configFile.AppSettings.SectionInformation.Name)
 
         Catch e As ConfigurationErrorsException
-            Console.WriteLine("Error writing app settings")
+            MsgBox("Error writing app settings: " & e.Message, MsgBoxStyle.Exclamation, _errorMessageTitle)
         End Try
     End Sub
 

@@ -92,15 +92,27 @@ Public Class FieldTests
     End Sub
 
     <Fact>
-    Public Sub CopyDataPairsTheFilledFieldsOfTwoPages()
+    Public Sub TheCopiesOfAFieldAreTheFieldsNumberedLikeIt()
+        Using host As New Host()
+            host.Control.LoadPDF(host.Renamed("1040ES.PDF", "1040ESClientFirstName_1", "1040ESAddress_Line"))
+            host.Control.SetFieldValue("1040ESAddress_1", "1 Main St")
+            Assert.Equal("1 Main St", host.Control.GetFieldValue("1040ESAddress_4"))
+            host.Control.SetFieldText("1040ESAddress_2", "2 Side St")
+            Assert.Equal("2 Side St", host.Control.GetFieldValue("1040ESAddress_4"))
+            Assert.Equal("", host.Control.GetFieldValue("1040ESAddress_Line"))
+            Assert.Empty(host.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CopyDataPairsTheFieldsOfTwoPages()
         Using host As New Host()
             host.Control.LoadPDF(host.FilePath("1040ES.PDF"))
-            host.Control.SetFieldValue("1040ESClientFirstName_1", "Ann")
+            host.Control.SetFormFieldText("1040ESAddress_1", "1 Main St")
             host.Control.SetFormFieldText("1040ESClientLastName_1", "Lee")
             host.Control.SetFormFieldText("1040ESClientLastName_2", "Old")
             host.Control.CopyData(0, 1)
-            Assert.Equal("Lee", host.Control.GetFieldValue("1040ESClientLastName_2"))
-            Assert.Equal("Ann", host.Control.GetFieldValue("1040ESClientFirstName_2"))
+            Assert.Equal({"1 Main St", "", "Lee"}, {"Address", "ClientFirstName", "ClientLastName"}.Select(Function(f) host.Control.GetFieldValue("1040ES" & f & "_2")))
         End Using
     End Sub
 

@@ -19,7 +19,7 @@ Public Class FormatTests
             Dim cases = {({"DIGITS", "12a34", "1,234"}), ({"AMOUNT", "$1,234.56", "1,235"}), ({"AMOUNTWITHCENTS", "1234.5", "1,234.50"}),
                          ({"DECIMAL", "0.5", "0.50"}), ({"CURRENCY", "-1234.5", "($1234.50)"}), ({"DATEDIGITSONLY", "01-02-2020", "01/02/2020"}),
                          ({"DATEDIGITSONLY", "1/2/2020", "1/2/2020"}), ({"SSNDIGITSONLY", "123 45 67890", "123-45-6789"}), ({"SSNDIGITSONLY", "1234", "1234"}),
-                         ({"SSN", "123456789", "123-45-6789"}), ({"SSN", "123-45-6789", "123--4-5-67"}), ({"EIN", "12345678901", "12-3456789"}),
+                         ({"SSN", "123456789", "123-45-6789"}), ({"SSN", "123-45-6789", "123-45-6789"}), ({"EIN", "12-3456789", "12-3456789"}), ({"EIN", "12345678901", "12-3456789"}),
                          ({"EINDIGITSONLY", "12-345", "12-345"}), ({"NAME", "ann", "ann"}), ({"DIGITS", "", ""})}
             For Each c In cases
                 Assert.Equal(c(2), host.Control.FormatFormFieldValue("key", c(1), c(0)))
@@ -59,6 +59,8 @@ Public Class FormatTests
             Assert.False(host.Control.ValidateFieldValue("k", "no", PDFValidateField.MATCH, , "Exempt"))
             Assert.False(host.Control.ValidateFieldValue("k", "987-65-4321", PDFValidateField.DISTINCT, "1040ESSpouseSSN_1"))
             Assert.True(host.Control.ValidateFieldValue("k", "987-65-4320", PDFValidateField.DISTINCT, "1040ESSpouseSSN_1"))
+            Assert.True(host.Control.ValidateFieldValue("k", "987-65-4321", PDFValidateField.SSN, "none"))
+            Assert.True(host.Control.ValidateFieldValue("k", "987-65-4321", PDFValidateField.DISTINCT, "none"))
             Assert.Equal({"Invalid Format: ###-##-####", "SSN Field must contain only Numeric Values", "Invalid Format: ###-##-####",
                           "TaxPayer and Spouse SSN cannot be same:  987-65-4321", "Invalid Format: ##-#######", "EID/EIN Field must contain Numeric Values",
                           "This Field value must be Exempt", "TaxPayer and Spouse SSN cannot be same: 987-65-4321"}, host.Messages)

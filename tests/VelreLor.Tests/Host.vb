@@ -90,14 +90,19 @@ Public Class Host
 
     ''' <summary>A copy of the current-year W-4 whose first check box is the push button SpecifyBalanceDue.</summary>
     Public Function ButtonForm() As String
-        Dim file As String = FilePath("Button.pdf")
+        Return Renamed("W4_CurrentYear.pdf", "taxpayerNameDiffers_CurrentYear", "SpecifyBalanceDue", 65536)
+    End Function
+
+    ''' <summary>A copy of a form in which one field has a new name, and the field flags given when they are not 0.</summary>
+    Public Function Renamed(form As String, name As String, newName As String, Optional flags As Integer = 0) As String
+        Dim file As String = FilePath(newName & ".pdf")
         If PdfSharp.Fonts.GlobalFontSettings.FontResolver Is Nothing Then
             PdfSharp.Fonts.GlobalFontSettings.FontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
         End If
-        Using pdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(FilePath("W4_CurrentYear.pdf"), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify)
-            Dim button As PdfSharp.Pdf.PdfDictionary = pdf.AcroForm.Fields("taxpayerNameDiffers_CurrentYear")
-            button.Elements.SetString("/T", "SpecifyBalanceDue")
-            button.Elements.SetInteger("/Ff", 65536)
+        Using pdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(FilePath(form), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Modify)
+            Dim field As PdfSharp.Pdf.PdfDictionary = pdf.AcroForm.Fields(name)
+            field.Elements.SetString("/T", newName)
+            If flags <> 0 Then field.Elements.SetInteger("/Ff", flags)
             pdf.Save(file)
         End Using
         Return file

@@ -51,7 +51,7 @@ Public Class PrintTests
             Assert.Contains("Street1", Host.Printed(Sub() host.Control.PrintPDFDocument()))
             host.FileAnswer = Nothing
             host.Control.PrintPDFDocument()
-            Assert.Single(host.Messages)
+            Assert.Empty(host.Messages)
         End Using
     End Sub
 

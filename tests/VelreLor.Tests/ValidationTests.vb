@@ -20,6 +20,7 @@ Public Class ValidationTests
             Assert.Equal("Enter an amount", host.Control.GetFormFieldValidationErrorMessage("1040ESVoucher1Dollars"))
             Assert.True(host.Control.ValidateFormFieldValue("1040ESAddress_1", "anything"))
             Assert.True(host.Control.ValidateFormFieldValue("", "anything"))
+            Assert.True(host.Control.ValidateFormFieldValue("none", "anything"))
             Assert.True(host.Control.ValidateFormFieldValue("1040ESClientSSN_1", ""))
             Assert.Throws(Of KeyNotFoundException)(Sub() host.Control.GetFormFieldValidationErrorMessage("1040ESAddress_1"))
             Assert.Empty(host.Messages)
