@@ -67,7 +67,7 @@ Inherits UserControl
         ' "1040ESSpouseSSN_", which matches the copies "_1" to "_4".
         Dim fieldNameSearchStr As String = _fieldKey.Substring(0, _fieldKey.Length - 1)
 
-        Dim groupingFieldForTextBox As List(Of O2S.Components.PDF4NET.Forms.PDFField) = (From fld In groupField Where fld.Name.StartsWith(fieldNameSearchStr) AndAlso fld.Name.Length = _fieldKey.Length AndAlso Char.IsDigit(fld.Name.Last())).ToList()
+        Dim groupingFieldForTextBox As List(Of O2S.Components.PDF4NET.Forms.PDFField) = (From fld In groupField Where IsFieldCopy(fld.Name, fieldNameSearchStr)).ToList()
 
         Trace.WriteLine($"entering SetFieldText(""{_fieldKey}"",""{_fieldValue}"")...")
         Try

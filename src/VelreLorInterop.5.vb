@@ -27,7 +27,7 @@ Partial Public Class VelreLorInterop
             ' given one that end in a digit belong to the group, and they must run 1 to Count with
             ' no gaps. An empty key makes Substring throw, which ends in the message box.
             Dim fieldKeyPrefix = _fieldKey.Substring(0, _fieldKey.Length - 1)
-            Dim _filerFields = _fields.Where(Function(x) x.Key.StartsWith(fieldKeyPrefix) AndAlso x.Key.Length = _fieldKey.Length AndAlso Char.IsDigit(x.Key.Last())).ToList() 'retrieve the numbered filer fields with same starting key
+            Dim _filerFields = _fields.Where(Function(x) IsFieldCopy(x.Key, fieldKeyPrefix)).ToList() 'retrieve the numbered filer fields with same starting key
 
             ' A field that is not a text box fails at this cast and ends in the message box rather
             ' than being skipped.
@@ -178,6 +178,14 @@ Partial Public Class VelreLorInterop
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, _errorMessageTitle)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A copy in a group is named the group prefix and one digit, such as "1040ESClientSSN_3" for
+    ''' the prefix "1040ESClientSSN_".
+    ''' </summary>
+    Private Function IsFieldCopy(ByVal fieldName As String, ByVal groupPrefix As String) As Boolean
+        Return fieldName.Length = groupPrefix.Length + 1 AndAlso fieldName.StartsWith(groupPrefix) AndAlso Char.IsDigit(fieldName.Last())
+    End Function
 
     Public Function ExtractSSNFromString(ByVal value As String) As String
         Trace.WriteLine("entering ExtractNumbersFromString...")
