@@ -21,7 +21,7 @@ Partial Public Class VelreLorInterop
         Trace.WriteLine("entering SetFieldValue...")
 
         Try
-            Dim _fields = PDFView4NetDisplay.Document.Form.Fields.ToList()
+            Dim _fields = pdfView4NetDisplay.Document.Form.Fields.ToList()
             ' The key minus its last character names a group. Example: "SSN2" gives prefix "SSN",
             ' and with SSN1 to SSN3 present all three receive the value. Only keys as long as the
             ' given one that end in a digit belong to the group, and they must run 1 to Count with
@@ -31,7 +31,7 @@ Partial Public Class VelreLorInterop
 
             ' A field that is not a text box fails at this cast and ends in the message box rather
             ' than being skipped.
-            fieldNode = CType(PDFView4NetDisplay.Document.Form.Fields(_fieldKey), PDFTextBoxField)
+            fieldNode = CType(pdfView4NetDisplay.Document.Form.Fields(_fieldKey), PDFTextBoxField)
             If fieldNode IsNot Nothing Then
                 If fieldNode.Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.TextBox Then
 
@@ -44,7 +44,7 @@ Partial Public Class VelreLorInterop
                                 .Value = Nothing
                                 .Value = _fieldValue
                                 .Text = _fieldValue
-                                PDFView4NetDisplay.Document.Form.Fields(fieldKeyPrefix & i.ToString).Value = _fieldValue
+                                pdfView4NetDisplay.Document.Form.Fields(fieldKeyPrefix & i.ToString).Value = _fieldValue
                                 .DefaultValue = Nothing
                             End With
 
@@ -55,7 +55,7 @@ Partial Public Class VelreLorInterop
                             .Value = Nothing
                             .Value = _fieldValue
                             .Text = _fieldValue
-                            PDFView4NetDisplay.Document.Form.Fields(_fieldKey).Value = _fieldValue
+                            pdfView4NetDisplay.Document.Form.Fields(_fieldKey).Value = _fieldValue
                             .DefaultValue = Nothing
                         End With
 
@@ -77,7 +77,7 @@ Partial Public Class VelreLorInterop
         GetFieldValue = Nothing
         Try
             Dim fieldNode As PDFField = Nothing
-            fieldNode = CType(PDFView4NetDisplay.Document.Form.Fields(fieldKey), PDFTextBoxField)
+            fieldNode = CType(pdfView4NetDisplay.Document.Form.Fields(fieldKey), PDFTextBoxField)
             If Not fieldNode Is Nothing Then
                 If fieldNode.Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.TextBox Then
                     GetFieldValue = CStr(fieldNode.Value)
@@ -100,7 +100,7 @@ Partial Public Class VelreLorInterop
             '
             ' - Retrieve CheckBox field value from the PDF Document by Key.
             '
-            Dim fieldNode As PDFField = CType(PDFView4NetDisplay.Document.Form.Fields(_fieldKey), PDFCheckBoxField)
+            Dim fieldNode As PDFField = CType(pdfView4NetDisplay.Document.Form.Fields(_fieldKey), PDFCheckBoxField)
             Dim checkBoxField As PDFCheckBoxField = CType(fieldNode, PDFCheckBoxField)
             If Not fieldNode Is Nothing Then
                 If fieldNode.Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.CheckBox Then
@@ -130,7 +130,7 @@ Partial Public Class VelreLorInterop
             '
             ' - Retrieve CheckBox field value from the PDF Document by Key.
             '
-            Dim fieldNode As PDFField = CType(PDFView4NetDisplay.Document.Form.Fields(fieldKey), PDFCheckBoxField)
+            Dim fieldNode As PDFField = CType(pdfView4NetDisplay.Document.Form.Fields(fieldKey), PDFCheckBoxField)
             Dim checkBoxField As PDFCheckBoxField = CType(fieldNode, PDFCheckBoxField)
             If Not fieldNode Is Nothing Then
                 If fieldNode.Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.CheckBox Then
@@ -157,7 +157,7 @@ Partial Public Class VelreLorInterop
     Public Sub SetCheckBoxValue(ByVal _fieldKey As String, ByVal _fieldValue As Boolean)
         Trace.WriteLine(String.Format("entering SetCheckBoxValue for key = ""{0}"" having value =  ""{1}""...", _fieldKey, _fieldValue.ToString()))
         Try
-            Dim fieldNode As PDFField = PDFView4NetDisplay.Document.Form.Fields(_fieldKey)
+            Dim fieldNode As PDFField = pdfView4NetDisplay.Document.Form.Fields(_fieldKey)
             If Not fieldNode Is Nothing Then
                 ' This cast throws for non-checkbox fields, so the type message below is reached
                 ' only if the cast succeeds.
@@ -358,8 +358,8 @@ Partial Public Class VelreLorInterop
                     If _fieldValue.Contains("-") Then _fieldValue = _fieldValue.Replace("-", "")
                     If _fieldValue.Length > 9 Then _fieldValue = _fieldValue.Substring(0, 9)
                     If _fieldValue.Length = 9 Then
-                        _formattedFiledValue = String.Format("{0}-{1}-{2}", _fieldValue.Substring(0, 3), _fieldValue.Substring(3, 2), _fieldValue.Substring(5))
-                        formattedFieldValue = _formattedFiledValue
+                        _formattedFieldValue = String.Format("{0}-{1}-{2}", _fieldValue.Substring(0, 3), _fieldValue.Substring(3, 2), _fieldValue.Substring(5))
+                        formattedFieldValue = _formattedFieldValue
                         ' Exit Try ends the Select. Input that is not nine characters after
                         ' trimming comes back unchanged.
                         Exit Try
@@ -370,8 +370,8 @@ Partial Public Class VelreLorInterop
                     If _fieldValue.Contains("-") Then _fieldValue = _fieldValue.Replace("-", "")
                     If _fieldValue.Length > 9 Then _fieldValue = _fieldValue.Substring(0, 9)
                     If _fieldValue.Length = 9 Then
-                        _formattedFiledValue = String.Format("{0}-{1}", _fieldValue.Substring(0, 2), _fieldValue.Substring(2))
-                        formattedFieldValue = _formattedFiledValue
+                        _formattedFieldValue = String.Format("{0}-{1}", _fieldValue.Substring(0, 2), _fieldValue.Substring(2))
+                        formattedFieldValue = _formattedFieldValue
                     End If
 
             End Select
@@ -486,7 +486,7 @@ Partial Public Class VelreLorInterop
 
 
         Dim fromPageFields As New List(Of PDFField)
-        With PDFView4NetDisplay.Document
+        With pdfView4NetDisplay.Document
             For Each mField In .Pages(copyFromPageIndex).Fields
                 fromPageFields.Add(CType(mField, PDFField))
             Next
@@ -499,7 +499,7 @@ Partial Public Class VelreLorInterop
 
 
         Dim toPageFields As New List(Of PDFField)
-        With PDFView4NetDisplay.Document
+        With pdfView4NetDisplay.Document
             For Each mField In .Pages(copyToPageIndex).Fields
                 toPageFields.Add(CType(mField, PDFField))
             Next
@@ -515,22 +515,22 @@ Partial Public Class VelreLorInterop
             Dim fromPageKey = fromPageInputFieldsKeys(index)
             Dim toPageKey = toPageInputFieldsKeys(index)
 
-            If PDFView4NetDisplay.Document.Form.Fields(toPageKey).Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.TextBox Then 'TextBox
+            If pdfView4NetDisplay.Document.Form.Fields(toPageKey).Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.TextBox Then 'TextBox
 
                 If fromPageInputFieldsWithValues.TryGetValue(fromPageKey, fromFieldValue) Then
                     SetFieldValue(toPageKey, fromFieldValue)
                     ' The value is also assigned directly after SetFieldValue, whose errors only
                     ' show a message.
-                    PDFView4NetDisplay.Document.Form.Fields(toPageKey).Value = CType(fromFieldValue, Object)
+                    pdfView4NetDisplay.Document.Form.Fields(toPageKey).Value = CType(fromFieldValue, Object)
                 End If
 
 
-            ElseIf PDFView4NetDisplay.Document.Form.Fields(toPageKey).Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.CheckBox Then
+            ElseIf pdfView4NetDisplay.Document.Form.Fields(toPageKey).Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.CheckBox Then
 
                 'CheckBox
                 Dim checkBoxValue As O2S.Components.PDF4NET.Forms.PDFCheckBoxField = CType(m_libraryDocument.Form.Fields(fromPageKey), O2S.Components.PDF4NET.Forms.PDFCheckBoxField)
                 SetCheckBoxValue(toPageKey, checkBoxValue.Checked)
-                PDFView4NetDisplay.Document.Form.Fields(toPageKey).Value = CType(checkBoxValue.Checked, Object)
+                pdfView4NetDisplay.Document.Form.Fields(toPageKey).Value = CType(checkBoxValue.Checked, Object)
             End If
 
         Next
@@ -544,18 +544,18 @@ Partial Public Class VelreLorInterop
             Case PDFFieldType.CheckBox
                 ' Convert.ToBoolean accepts "True" or "False" in any case. Any other text throws,
                 ' and this method does not catch it.
-                CType(PDFView4NetDisplay.Document.Form.Fields(fieldKey), PDFCheckBoxField).Checked = Convert.ToBoolean(fieldValue)
+                CType(pdfView4NetDisplay.Document.Form.Fields(fieldKey), PDFCheckBoxField).Checked = Convert.ToBoolean(fieldValue)
             Case PDFFieldType.TextBox
-                With PDFView4NetDisplay.Document.Form.Fields(fieldKey)
+                With pdfView4NetDisplay.Document.Form.Fields(fieldKey)
                     Select Case fillType
                         Case PDFFillFields.Fill
                             ' Only the first widget is shown or hidden. Fill and Block are exact
                             ' opposites, so one undoes the other.
                             .Widgets.Item(0).VisibilityStatus = PDFFieldWidgetVisibilityStatus.Visible
-                            PDFView4NetDisplay.Document.Form.Fields(fieldKey).ReadOnly = False
+                            pdfView4NetDisplay.Document.Form.Fields(fieldKey).ReadOnly = False
                         Case PDFFillFields.Block
                             .Widgets.Item(0).VisibilityStatus = PDFFieldWidgetVisibilityStatus.NoView
-                            PDFView4NetDisplay.Document.Form.Fields(fieldKey).ReadOnly = True
+                            pdfView4NetDisplay.Document.Form.Fields(fieldKey).ReadOnly = True
                     End Select
                 End With
         End Select

@@ -13,7 +13,6 @@ Imports O2S.Components.PDF4NET.Annotations
 Imports O2S.Components.PDF4NET
 Imports System.Xml.Linq
 Imports System.Linq
-Imports VelreLor.clsCommon
 Imports O2S.Components.PDF4NET.Forms
 
 Partial Public Class VelreLorInterop
@@ -286,35 +285,35 @@ Inherits UserControl
                 Dim voucherID = CStr((From voucher In vouchers.Descendants
                                       Select voucher).First)
                 For Each voucher In vouchers.Descendants
-                    Dim fiellName As String = voucher.Value.ToString
+                    Dim fieldName As String = voucher.Value.ToString
                     If voucher.Name.ToString = "Dollars" Then
                         Select Case voucherID
                             Case "1"
-                                SetFieldText(fiellName, calculated_Dollars1)
+                                SetFieldText(fieldName, calculated_Dollars1)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_Dollars1
                             Case "2"
-                                SetFieldText(fiellName, calculated_Dollars2)
+                                SetFieldText(fieldName, calculated_Dollars2)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_Dollars2
                             Case "3"
-                                SetFieldText(fiellName, calculated_Dollars3)
+                                SetFieldText(fieldName, calculated_Dollars3)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_Dollars3
                             Case "4"
-                                SetFieldText(fiellName, calculated_Dollars4)
+                                SetFieldText(fieldName, calculated_Dollars4)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_Dollars4
                         End Select
                     ElseIf voucher.Name.ToString = "Cents" Then
                         Select Case voucherID
                             Case "1"
-                                SetFieldText(fiellName, calculated_cent1)
+                                SetFieldText(fieldName, calculated_cent1)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_cent1
                             Case "2"
-                                SetFieldText(fiellName, calculated_cent2)
+                                SetFieldText(fieldName, calculated_cent2)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_cent2
                             Case "3"
-                                SetFieldText(fiellName, calculated_cent3)
+                                SetFieldText(fieldName, calculated_cent3)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_cent3
                             Case "4"
-                                SetFieldText(fiellName, calculated_cent4)
+                                SetFieldText(fieldName, calculated_cent4)
                                 _pdfDocument.Form.Fields(voucher.Value.ToString).Value = calculated_cent4
                         End Select
                     End If
@@ -380,18 +379,18 @@ Inherits UserControl
                     ' The last voucher in the XML is the source. Its field names, looked up by
                     ' element name, supply the values copied into every voucher whose ID is not
                     ' "4", so the last voucher is expected to be voucher 4.
-                    Dim flname As XElement = (From pymntVce As XElement In doc Select pymntVce).Last
+                    Dim lastVoucher As XElement = (From pymntVce As XElement In doc Select pymntVce).Last
                     For Each voucher In vouchers.Descendants
                         ' Dollars and Cents stay with each voucher. Every other field is copied.
                         If voucher.Name.ToString <> "VoucherID" AndAlso voucher.Name.ToString <> "Dollars" AndAlso voucher.Name.ToString <> "Cents" Then
-                            Dim p_fieldName As String = CType(flname.Element(voucher.Name.ToString), String)
-                            Dim fiellName As String = voucher.Value.ToString
+                            Dim sourceFieldName As String = CType(lastVoucher.Element(voucher.Name.ToString), String)
+                            Dim fieldName As String = voucher.Value.ToString
                             ' The source field must exist in the library document, or the lookup
                             ' throws and the remaining vouchers are not copied.
-                            Dim textValue As String = m_libraryDocument.Form.Fields(p_fieldName).Value.ToString
-                            SetFieldText(fiellName, textValue)
+                            Dim textValue As String = m_libraryDocument.Form.Fields(sourceFieldName).Value.ToString
+                            SetFieldText(fieldName, textValue)
                             Dim pdfDoc As O2S.Components.PDFView4NET.PDFDocument = pdfView4NetDisplay.Document
-                            pdfDoc.Form.Fields(fiellName).Value = textValue
+                            pdfDoc.Form.Fields(fieldName).Value = textValue
                         End If
                     Next
                 End If
@@ -408,12 +407,12 @@ Inherits UserControl
     Public Sub Duplicate_W4TaxPayer(path As String, fullYear As Boolean)
         Trace.WriteLine($"entering Duplicate_W4TaxPayer...")
         Dim _doc As XDocument = Nothing
-        Dim print_w4 As String
+        Dim prefixStr As String
         ' True reads the W4_TaxPayer section and False reads the W4_Spouse section.
         If fullYear = True Then
-            print_w4 = "TaxPayer"
+            prefixStr = "TaxPayer"
         Else
-            print_w4 = "Spouse"
+            prefixStr = "Spouse"
         End If
         Try
             ' A missing file is only traced, so the user sees no message.
@@ -421,7 +420,7 @@ Inherits UserControl
                 Trace.WriteLine(W4_XMLPath & " not found, or does not exist.")
             Else
                 _doc = XDocument.Load(path & W4_XMLPath)
-                Dim docW4 = From W4Selectyear In _doc.Descendants("W4_" + print_w4).Descendants("Year")
+                Dim docW4 = From W4Selectyear In _doc.Descendants("W4_" + prefixStr).Descendants("Year")
 
                 For Each taxPayerYear In docW4
                     Dim yearSelected = CStr((From year In taxPayerYear.Descendants("YearSelected") Select year).First)
@@ -429,14 +428,14 @@ Inherits UserControl
                         ' The first Year entry is the source. It is copied into every entry whose
                         ' YearSelected is not "CurrentYear", so the first entry is expected to be
                         ' the current year.
-                        Dim flname As XElement = (From txY In docW4 Select txY).First
+                        Dim firstYear As XElement = (From txY In docW4 Select txY).First
                         For Each year As XElement In taxPayerYear.Descendants
                             ' Filing status, total allowances and additional amount stay with each
                             ' year. Every other element is copied.
-                            If year.Name.ToString <> print_w4 + "_Single" AndAlso year.Name.ToString <> print_w4 + "_Married" AndAlso year.Name.ToString <> print_w4 + "_MarriedSingleRate" AndAlso year.Name.ToString <> print_w4 + "_TotalAllowances" AndAlso year.Name.ToString <> print_w4 + "_AdditionalAmount" AndAlso year.Name.ToString <> "YearSelected" Then
-                                Dim p_fieldName As String = CType(flname.Element(year.Name.ToString), String)
+                            If year.Name.ToString <> prefixStr + "_Single" AndAlso year.Name.ToString <> prefixStr + "_Married" AndAlso year.Name.ToString <> prefixStr + "_MarriedSingleRate" AndAlso year.Name.ToString <> prefixStr + "_TotalAllowances" AndAlso year.Name.ToString <> prefixStr + "_AdditionalAmount" AndAlso year.Name.ToString <> "YearSelected" Then
+                                Dim sourceFieldName As String = CType(firstYear.Element(year.Name.ToString), String)
                                 Dim fieldName As String = year.Value.ToString
-                                Dim fieldValue As String = m_libraryDocument.Form.Fields(p_fieldName).Value.ToString
+                                Dim fieldValue As String = m_libraryDocument.Form.Fields(sourceFieldName).Value.ToString
                                 SetFieldText(fieldName, fieldValue)
                                 Dim pdfdocument As O2S.Components.PDFView4NET.PDFDocument = pdfView4NetDisplay.Document
                                 pdfdocument.Form.Fields(fieldName).Value = fieldValue

@@ -241,10 +241,10 @@ Partial Public Class VelreLorInterop
 
     Public Property FormattedFieldValue As String
         Get
-            Return Me._formattedFiledValue
+            Return Me._formattedFieldValue
         End Get
         Set(value As String)
-            Me._formattedFiledValue = value
+            Me._formattedFieldValue = value
         End Set
     End Property
 

@@ -61,9 +61,9 @@ Partial Public Class VelreLorInterop
 
     Public Sub SavePDF_WMF(ByVal fullPath As String)
         Trace.WriteLine("entering SavePDF_WMF...")
-        Dim typeHiglightcolor As List(Of Forms.PDFField) = pdfView4NetDisplay.Document.Form.Fields.ToList
+        Dim viewFields As List(Of Forms.PDFField) = pdfView4NetDisplay.Document.Form.Fields.ToList
 
-        Dim typeHiglightcolor_field As List(Of String) = (From field In typeHiglightcolor Where field.Type = Forms.PDFFieldType.ComboBox _
+        Dim comboBoxNames As List(Of String) = (From field In viewFields Where field.Type = Forms.PDFFieldType.ComboBox _
                                                     Select field.Name).ToList()
         Dim dirName As String = Path.GetDirectoryName(fullPath)
         ' The combo box back colors are cleared before saving so the highlight is not written into
@@ -72,8 +72,8 @@ Partial Public Class VelreLorInterop
         If Directory.Exists(dirName) Then
             'First, set the back color to Transparent so, the back color will not save
             'in the PDf document
-            For Each _from_Field As String In typeHiglightcolor_field
-                SetFieldHighlightColor(_from_Field, PDFFillFields.Empty, 0)
+            For Each comboBoxName As String In comboBoxNames
+                SetFieldHighlightColor(comboBoxName, PDFFillFields.Empty, 0)
 
             Next
 
@@ -85,8 +85,8 @@ Partial Public Class VelreLorInterop
                 fs.Dispose()
 
                 'Now Set the Highlight Color, otherwise the field will not look as it should
-                For Each _from_Field As String In typeHiglightcolor_field
-                    SetFieldHighlightColor(_from_Field, PDFFillFields.Fill, 0)
+                For Each comboBoxName As String In comboBoxNames
+                    SetFieldHighlightColor(comboBoxName, PDFFillFields.Fill, 0)
                 Next
             End Try
         End If
@@ -505,21 +505,21 @@ Partial Public Class VelreLorInterop
         Try
             Dim fieldValue As String
             If Me._pdfFormType = PdfFormType.NONE Then
-                Dim fieldvalue1 As String = e.Field.Value.ToString()
+                Dim newValue As String = e.Field.Value.ToString()
 
                 KeyDownEvent_Field(e.Field.Name, e.Field.Value.ToString())
                 ' The flag and formatted value read here are the fields checked right after
                 ' KeyDownEvent_Field. A False flag passes Nothing to SetFieldValue, and a
                 ' non-empty formatted value replaces the raw text.
                 If (_isValidField = False) Then
-                    fieldvalue1 = Nothing
+                    newValue = Nothing
                 Else
-                    If Not String.IsNullOrEmpty(Me._formattedFiledValue) Then
-                        fieldvalue1 = Me._formattedFiledValue
+                    If Not String.IsNullOrEmpty(Me._formattedFieldValue) Then
+                        newValue = Me._formattedFieldValue
                     End If
                 End If
 
-                SetFieldValue(e.Field.Name, fieldvalue1)
+                SetFieldValue(e.Field.Name, newValue)
                 FieldValueChange(True, e.Field.Name)
 
                 If (IsReadOnlyField(e.Field.Name) = False) Then
@@ -530,7 +530,7 @@ Partial Public Class VelreLorInterop
                 End If
                 ' Cleared so a formatted value from this field cannot be applied to the next field
                 ' edited.
-                Me._formattedFiledValue = String.Empty
+                Me._formattedFieldValue = String.Empty
                 _isValidField = True
             End If
 

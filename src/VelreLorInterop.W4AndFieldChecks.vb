@@ -56,7 +56,7 @@ Partial Public Class VelreLorInterop
             If Not yearSelected = "CurrentYear" Then
                 ' The first Year element supplies the source field names, and each later element
                 ' names the fields that receive its values, matched by element name.
-                Dim twentySixYear As XElement = (From item As XElement In node Select item).First
+                Dim firstYear As XElement = (From item As XElement In node Select item).First
                 For Each child As XElement In year.Descendants
                     ' Filing status, allowance and additional amount entries are left out, so they
                     ' are not carried to the next year.
@@ -68,23 +68,23 @@ Partial Public Class VelreLorInterop
                     Not child.Name.ToString() = "YearSelected" Then
                         ' Converting the XElement to String gives the element's value, which is a
                         ' PDF field name rather than form data.
-                        Dim fieldKey As String = twentySixYear.Element(child.Name.ToString())
-                        Dim fieldValue As String = child.Value.ToString()
+                        Dim sourceKey As String = firstYear.Element(child.Name.ToString())
+                        Dim targetKey As String = child.Value.ToString()
 
-                        Dim libraryDoc As PDFDocument = pdfView4NetDisplay.Document
+                        Dim viewDocument As PDFDocument = pdfView4NetDisplay.Document
                         ' The source field is read from m_libraryDocument, a PDF4NET document, so
                         ' its type is compared with the PDF4NET enum; writes go to the displayed
                         ' PDFView4NET document.
-                        If m_libraryDocument.Form.Fields.Item(fieldKey).Type = O2S.Components.PDF4NET.Forms.PDFFieldType.CheckBox Then
-                            Dim chk As O2S.Components.PDF4NET.Forms.PDFCheckBoxField = m_libraryDocument.Form.Fields(fieldKey)
-                            SetCheckBoxValue(fieldValue, chk.Checked)
+                        If m_libraryDocument.Form.Fields.Item(sourceKey).Type = O2S.Components.PDF4NET.Forms.PDFFieldType.CheckBox Then
+                            Dim chk As O2S.Components.PDF4NET.Forms.PDFCheckBoxField = m_libraryDocument.Form.Fields(sourceKey)
+                            SetCheckBoxValue(targetKey, chk.Checked)
                             '---set PDFView4net form value---
-                            libraryDoc.Form.Fields(fieldValue).Value = chk.Checked
+                            viewDocument.Form.Fields(targetKey).Value = chk.Checked
                         Else
-                            Dim fieldValueText As String = m_libraryDocument.Form.Fields.Item(fieldKey).Value.ToString()
-                            SetFieldText(fieldValue, fieldValueText)
+                            Dim fieldValueText As String = m_libraryDocument.Form.Fields.Item(sourceKey).Value.ToString()
+                            SetFieldText(targetKey, fieldValueText)
                             '---set PDFView4net form value---
-                            libraryDoc.Form.Fields(fieldValue).Value = fieldValueText
+                            viewDocument.Form.Fields(targetKey).Value = fieldValueText
                         End If
                     End If
                 Next
@@ -134,23 +134,23 @@ Partial Public Class VelreLorInterop
                     Not child.Name.ToString() = "TaxPayer_AdditionalAmount" AndAlso _
                     Not child.Name.ToString() = "YearSelected" Then
 
-                        Dim currentYearKey As String = child.Value.ToString()
+                        Dim taxpayerKey As String = child.Value.ToString()
                         ' The spouse field name is the taxpayer name with "taxpayer" replaced,
                         ' case-sensitive, e.g. taxpayerSSN_CurrentYear becomes
                         ' spouseSSN_CurrentYear.
-                        Dim nextYearKey As String = child.Value.ToString().Replace("taxpayer", "spouse")
+                        Dim spouseKey As String = child.Value.ToString().Replace("taxpayer", "spouse")
 
-                        Dim libraryDoc As PDFDocument = pdfView4NetDisplay.Document
+                        Dim viewDocument As PDFDocument = pdfView4NetDisplay.Document
                         ' This uses the PDFView4NET enum because the field comes from the
                         ' displayed document.
-                        If pdfView4NetDisplay.Document.Form.Fields.Item(currentYearKey).Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.CheckBox Then
-                            Dim chk As PDFCheckBoxField = pdfView4NetDisplay.Document.Form.Fields(currentYearKey)
+                        If pdfView4NetDisplay.Document.Form.Fields.Item(taxpayerKey).Type = O2S.Components.PDFView4NET.Forms.PDFFieldType.CheckBox Then
+                            Dim chk As PDFCheckBoxField = pdfView4NetDisplay.Document.Form.Fields(taxpayerKey)
 
                             '---Set form field value here---
-                            libraryDoc.Form.Fields(nextYearKey).Value = chk.Checked
+                            viewDocument.Form.Fields(spouseKey).Value = chk.Checked
                         Else
-                            Dim CurrentYearText = GetFormFieldText(currentYearKey)
-                            SetFormFieldText(nextYearKey, CurrentYearText)
+                            Dim taxpayerText = GetFormFieldText(taxpayerKey)
+                            SetFormFieldText(spouseKey, taxpayerText)
                         End If
 
                     End If

@@ -635,7 +635,7 @@ Partial Public Class VelreLorInterop
     Dim invalidFieldError As String = Nothing
     Dim ms_Temp As New IO.MemoryStream()
     Dim _pdfFormFieldsList As List(Of O2S.Components.PDF4NET.Forms.PDFField)
-    Dim _formattedFiledValue As String
+    Dim _formattedFieldValue As String
 
 #End Region
 
