@@ -152,7 +152,6 @@ Partial Public Class VelreLorInterop
         If _pdfFormType <> PdfFormType.NONE Then
             Exit Sub
         End If
-        Dim KeyEventArgs = _fieldValue
         Try
             RaiseEvent FieldKeyDown(_fieldKey, _fieldValue)
         Catch ex As Exception

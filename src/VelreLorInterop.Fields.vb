@@ -488,7 +488,7 @@ Partial Public Class VelreLorInterop
         Dim fromPageFields As New List(Of PDFField)
         With pdfView4NetDisplay.Document
             For Each mField In .Pages(copyFromPageIndex).Fields
-                fromPageFields.Add(CType(mField, PDFField))
+                fromPageFields.Add(mField)
             Next
         End With
 
@@ -501,7 +501,7 @@ Partial Public Class VelreLorInterop
         Dim toPageFields As New List(Of PDFField)
         With pdfView4NetDisplay.Document
             For Each mField In .Pages(copyToPageIndex).Fields
-                toPageFields.Add(CType(mField, PDFField))
+                toPageFields.Add(mField)
             Next
         End With
 
@@ -521,7 +521,7 @@ Partial Public Class VelreLorInterop
                     SetFieldValue(toPageKey, fromFieldValue)
                     ' The value is also assigned directly after SetFieldValue, whose errors only
                     ' show a message.
-                    pdfView4NetDisplay.Document.Form.Fields(toPageKey).Value = CType(fromFieldValue, Object)
+                    pdfView4NetDisplay.Document.Form.Fields(toPageKey).Value = fromFieldValue
                 End If
 
 
@@ -530,7 +530,7 @@ Partial Public Class VelreLorInterop
                 'CheckBox
                 Dim checkBoxValue As O2S.Components.PDF4NET.Forms.PDFCheckBoxField = CType(m_libraryDocument.Form.Fields(fromPageKey), O2S.Components.PDF4NET.Forms.PDFCheckBoxField)
                 SetCheckBoxValue(toPageKey, checkBoxValue.Checked)
-                pdfView4NetDisplay.Document.Form.Fields(toPageKey).Value = CType(checkBoxValue.Checked, Object)
+                pdfView4NetDisplay.Document.Form.Fields(toPageKey).Value = checkBoxValue.Checked
             End If
 
         Next

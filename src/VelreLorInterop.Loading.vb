@@ -257,7 +257,6 @@ Partial Public Class VelreLorInterop
         Dim _doc As PDFDocument = Me.DisplayDocument
         Dim field As PDFField
         Dim textbox As PDFTextBoxField
-        Dim button As PDFPushButtonField
         Dim maxLength As Short
 
 
@@ -272,12 +271,6 @@ Partial Public Class VelreLorInterop
             Trace.WriteLine("found " & _doc.Form.Fields.Count.ToString() & " fields")
 
             For Each field In _doc.Form.Fields
-                If (field.Type = Forms.PDFFieldType.PushButton) Then
-                    button = DirectCast(_doc.Form.Fields(field.Name), PDFPushButtonField)
-                End If
-
-
-
                 If (field.Type = PDFFieldType.TextBox) Then
                     If fieldValidations IsNot Nothing Then
                         If fieldValidations.ContainsKey(field.Name) Then
@@ -430,8 +423,6 @@ Partial Public Class VelreLorInterop
 
             Trace.WriteLine("loading " & fullPath & "...")
 
-            Dim shortName As String = Path.GetFileNameWithoutExtension(fullPath)
-
             Me.pdfView4NetDisplay.Document = Nothing
             Dim tmpDocument As New PDFDocument
             tmpDocument.SerialNumber = Me.pdf4viewNet_serialNumber
@@ -464,7 +455,6 @@ Partial Public Class VelreLorInterop
             Me._pgmdirPath = fullPath
             ' Unlike LoadForm, no validations or length limits are applied here.
             If File.Exists(fullPath) Then
-                Dim shortName As String = Path.GetFileNameWithoutExtension(fullPath)
                 Me.pdfView4NetDisplay.Document = Nothing
                 Dim tmpDocument As New PDFDocument
                 tmpDocument.SerialNumber = Me.pdf4viewNet_serialNumber

@@ -96,7 +96,7 @@ Partial Public Class VelreLorInterop
         Try
             ' If getting the handle fails, the message is shown and the function returns
             ' IntPtr.Zero.
-            Hwnd = Control.FromHandle(Me.Handle).Handle
+            Hwnd = Me.Handle
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, _errorMessageTitle)
         End Try
@@ -355,9 +355,7 @@ Partial Public Class VelreLorInterop
                 e.Graphics.RotateTransform(-90)
             End If
 
-            Dim printContent As New O2S.Components.PDFView4NET.Printing.PDFPrintContent
-            printContent = O2S.Components.PDFView4NET.Printing.PDFPrintContent.All
-            pdfFile.RenderPage(currentPage, e.Graphics, 0, 0, printContent)
+            pdfFile.RenderPage(currentPage, e.Graphics, 0, 0, O2S.Components.PDFView4NET.Printing.PDFPrintContent.All)
 
 
             ' Only mode 2 advances through the file and sets HasMorePages. Any other value leaves
@@ -394,8 +392,7 @@ Partial Public Class VelreLorInterop
     End Sub
 
     Public Function GetFormFieldText(ByVal fieldKey As String) As String
-        Dim formFieldValue As String = Me.pdfView4NetDisplay.Document.Form.Fields(fieldKey).Value
-        Return formFieldValue
+        Return Me.pdfView4NetDisplay.Document.Form.Fields(fieldKey).Value
     End Function
 
 
@@ -405,8 +402,7 @@ Partial Public Class VelreLorInterop
     Public Function GetFormFieldValidationErrorMessage(ByVal fieldKey As String) As String
         ' Item throws for a key that has no validation entry; callers must pass a key that has a
         ' rule.
-        Dim message As String = Me.fieldValidations.Item(fieldKey).Message
-        Return message
+        Return Me.fieldValidations.Item(fieldKey).Message
     End Function
 
     Public Sub SetZoom(ByVal zoomPercent As Single)

@@ -297,7 +297,6 @@ Partial Public Class VelreLorInterop
                     Trace.WriteLine("validating field " & fieldKey)
                     Dim likePattern As String = fieldValidations.Item(fieldKey).LikePattern
                     Dim regExPattern = fieldValidations.Item(fieldKey).RegExPattern
-                    Dim message As String = fieldValidations.Item(fieldKey).Message
 
 
                     '--Check for pattern & validate fields--
