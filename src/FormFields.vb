@@ -3,10 +3,6 @@ Imports O2S.Components.PDFView4NET.Annotations
 Imports O2S.Components.PDFView4NET.Graphics
 
 
-#Region " Class Single Source Controls ==================================================================================================================== "
-
-#Region " PDFView base class for Annotations =========================================================================================================== "
-
     ''' <summary>
     ''' Plain public fields with no defaults set here: strings start as Nothing, flags False and
     ''' MaxLength 0, and Short caps MaxLength at 32767.
@@ -54,7 +50,3 @@ Imports O2S.Components.PDFView4NET.Graphics
         Public Property DefaultBorderWidth As Double
 
     End Class
-
-#End Region
-
-#End Region

@@ -188,7 +188,7 @@ Partial Public Class VelreLorInterop
     End Function
 
     Public Function ExtractSSNFromString(ByVal value As String) As String
-        Trace.WriteLine("entering ExtractNumbersFromString...")
+        Trace.WriteLine("entering ExtractSSNFromString...")
         ' Keeps digits and hyphens only, so "123 45-6789" becomes "12345-6789".
         Dim allowedChars As String = "01234567890-"
         Return New String(value.Where(Function(c) allowedChars.Contains(c)).ToArray())

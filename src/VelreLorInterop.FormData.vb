@@ -18,8 +18,6 @@ Imports O2S.Components.PDF4NET.Forms
 Partial Public Class VelreLorInterop
 Inherits UserControl
 
-#Region "Implementation Of Interfaces Methods"
-
 #Region "Variables"
 
 #End Region
@@ -449,8 +447,6 @@ Inherits UserControl
         End Try
         Trace.WriteLine($"leaving Duplicate_W4TaxPayer...")
     End Sub
-
-#End Region
 
 #End Region
 

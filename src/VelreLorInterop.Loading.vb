@@ -292,7 +292,7 @@ Partial Public Class VelreLorInterop
             MsgBox(ex.Message, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, _errorMessageTitle)
         End Try
 
-        Trace.WriteLine("entering ApplyFieldLengthRestrictionsToForm...")
+        Trace.WriteLine("leaving ApplyFieldLengthRestrictionsToForm...")
 
     End Sub
 

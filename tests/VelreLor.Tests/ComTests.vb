@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 
-''' <summary>J13 COM hosting.</summary>
+''' <summary>COM hosting.</summary>
 Public Class ComTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>J10 a user edits a field in the viewer.</summary>
+''' <summary>A user edits a field in the viewer.</summary>
 Public Class EditTests
 
     <Fact>

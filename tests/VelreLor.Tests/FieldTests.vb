@@ -1,4 +1,4 @@
-''' <summary>J4 read and write fields.</summary>
+''' <summary>Read and write fields.</summary>
 Public Class FieldTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports System.Threading
 
-''' <summary>J8 format and check values.</summary>
+''' <summary>Format and check values.</summary>
 Public Class FormatTests
 
     <Fact>

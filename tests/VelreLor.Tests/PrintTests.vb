@@ -1,4 +1,4 @@
-''' <summary>J12 printing, to the CUPS printer PDF.</summary>
+''' <summary>Printing, to the CUPS printer PDF.</summary>
 Public Class PrintTests
 
     Private Shared Function FilledVouchers(host As Host) As String

@@ -1,4 +1,4 @@
-''' <summary>J3 save the filled form.</summary>
+''' <summary>Save the filled form.</summary>
 Public Class SaveTests
 
     <Fact>

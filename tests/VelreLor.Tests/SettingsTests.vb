@@ -1,6 +1,6 @@
 Imports System.Configuration
 
-''' <summary>J14 host settings.</summary>
+''' <summary>Host settings.</summary>
 Public Class SettingsTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>J9 field rules from ValidationsAndRestrictions.xml.</summary>
+''' <summary>Field rules from ValidationsAndRestrictions.xml.</summary>
 Public Class ValidationTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>J1 show a PDF form, J2 show several PDFs as one, J11 pages and zoom.</summary>
+''' <summary>Show a PDF form, show several PDFs as one, pages and zoom.</summary>
 Public Class ViewerTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>J5 1040-ES vouchers, J6 1041-ES vouchers.</summary>
+''' <summary>1040-ES vouchers, 1041-ES vouchers.</summary>
 Public Class VoucherTests
 
     <Fact>

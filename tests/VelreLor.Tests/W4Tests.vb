@@ -1,4 +1,4 @@
-''' <summary>J7 W-4 for one or two years.</summary>
+''' <summary>W-4 for one or two years.</summary>
 Public Class W4Tests
 
     <Fact>
